@@ -1,0 +1,92 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The jobs of the program, each through Form1 and the DMCC SDK replacement as the program joins
+''' them, against the AES stand-in.
+''' </summary>
+Public Class FormTests
+    <Fact>
+    Public Sub StartOpensTheWindowWithItsDefaults()
+        Using app As New FormRunner()
+            Dim addresses = Dns.GetHostEntry(Dns.GetHostName()).AddressList.Select(Function(a) a.ToString())
+            Assert.Contains(app.Control("localIpAddressTextbox").Text, addresses)
+            Assert.Equal("192.168.5.230", app.Control("AesIpAddr").Text)
+            Assert.Equal("1003", app.Control("extension").Text)
+            Assert.Equal("1025", app.Control("recordingExtension").Text)
+            Assert.Equal("dmccuser", app.Control("globalHandleTextbox").Text)
+            Assert.False(app.Control("recordButton").Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RegisterRegistersBothExtensions()
+        Using aes As New AesStandIn(), app As New FormRunner()
+            app.Register()
+            app.WaitForMessage("Originator registered!")
+            app.WaitForMessage("Recorder registered")
+            aes.WaitForLine("RegisterTerminal 1003:", "None", "-> ok 1")
+            aes.WaitForLine("RegisterTerminal 1025:", "Client 127.0.0.1 4725 127.0.0.1 4726", "-> ok 1")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RegisterShowsTheMistakesThatItChecks()
+        Using app As New FormRunner()
+            app.Register()
+            app.WaitForMessage("Start Application Failed")
+        End Using
+        Using aes As New AesStandIn()
+            Using app As New FormRunner()
+                app.OnUi(Sub() app.Control("extension").Text = "1999")
+                app.Register()
+                app.WaitForMessage("Did not get a Device ID.")
+                app.WaitForMessage("Recorder registered")
+                aes.WaitForLine("GetDeviceId 1999", "error: Unknown extension")
+            End Using
+            Using app As New FormRunner()
+                app.OnUi(Sub() app.Control("recordingPassword").Text = "WRONG")
+                app.Register()
+                app.WaitForMessage("Error on recording device registration: Invalid extension password")
+                app.WaitForMessage("Originator registered!")
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RecordToPcBoxShowsAndHidesTheToneBox()
+        Using app As New FormRunner()
+            app.Check("RecordtoPcCheckBox", False)
+            Assert.False(app.Control("playToneCheckbox").Visible)
+            app.Check("RecordtoPcCheckBox", True)
+            Assert.True(app.Control("playToneCheckbox").Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HoverOverLocalIpAddressListsTheAddresses()
+        Dim addresses = Dns.GetHostEntry(Dns.GetHostName()).AddressList
+        Assert.True(addresses.Length > 1, "the tests need a host with two addresses: run them with tests/run")
+        Using app As New FormRunner()
+            Dim box As Control = app.Control("localIpAddressTextbox")
+            app.OnUi(Sub() GetType(Control).GetMethod("OnMouseHover", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {EventArgs.Empty}))
+            Dim tip As String = app.Form.GetType().GetField("_toolTip1", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(app.Form).GetToolTip(box)
+            Assert.StartsWith("This is the IP Address of the NIC where media will be sent to.", tip)
+            Assert.All(addresses, Sub(a) Assert.Contains(a.ToString(), tip))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClosingUnregistersBothExtensionsAndShutsDown()
+        Using aes As New AesStandIn()
+            Using app As New FormRunner()
+                app.Register()
+                app.WaitForMessage("Recorder registered")
+                app.WaitForMessage("Originator registered!")
+            End Using
+            aes.WaitForLine("UnregisterTerminal 1025:", "-> ok")
+            aes.WaitForLine("UnregisterTerminal 1003:", "-> ok")
+            aes.WaitForLine("ShutDown ApplicationShuttingDown", "-> ok")
+            aes.WaitForLine("session ended")
+        End Using
+    End Sub
+End Class
