@@ -89,4 +89,84 @@ Public Class FormTests
             aes.WaitForLine("session ended")
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CallIsRecordedToThePcAutomatically()
+        Using aes As New AesStandIn(), app As New FormRunner()
+            app.RegisterBoth()
+            aes.CallExtension()
+            FormFilled(app, "recordedFileSizeTextBox", Function(size) CInt(size) >= 1600)
+            aes.HangUp()
+            FormFilled(app, "fileNameToBePlayed", Function(name) name.StartsWith("c:\PhoneLog\") AndAlso name.EndsWith("_5551234.wav"))
+            Dim recording() As Byte = ReadWhenClosed(app.Text("fileNameToBePlayed"))
+            Assert.Equal(File.ReadAllBytes("c:\PhoneLog\conferenceTone.wav").Take(32), recording.Take(32))
+            AssertLoopOf(AesStandIn.CallerAudio, recording.Skip(32).ToArray())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StartAndStopRecordingRecordsToThePc()
+        Using aes As New AesStandIn(), app As New FormRunner()
+            app.Check("autoRecordCheckBox", False)
+            app.RegisterBoth()
+            aes.CallExtension()
+            FormRunner.WaitFor(Function() app.Form.Invoke(Function() app.Control("recordButton").Enabled), "Start Recording")
+            app.Click("recordButton")
+            FormFilled(app, "recordedFileSizeTextBox", Function(size) CInt(size) >= 1600)
+            app.Click("recordButton")
+            aes.WaitForLine("event HookswitchEvent True to 1025:")
+            Assert.Equal("Start Recording", app.Text("recordButton"))
+            AssertLoopOf(AesStandIn.CallerAudio, ReadWhenClosed(app.Text("fileNameToBePlayed")).Skip(32).ToArray())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ToneIsPlayedToTheCallerWhileRecordingToThePc()
+        Using aes As New AesStandIn(), app As New FormRunner()
+            app.Check("playToneCheckbox", True)
+            app.RegisterBoth()
+            aes.CallExtension()
+            Dim heardFile As New FileInfo(Path.Combine(aes.Folder, "1003-heard.raw"))
+            FormRunner.WaitFor(Function()
+                                   heardFile.Refresh()
+                                   Return heardFile.Exists AndAlso heardFile.Length >= 1600
+                               End Function, "the caller to hear the tone")
+            aes.HangUp()
+            Dim heard() As Byte = File.ReadAllBytes(heardFile.FullName)
+            AssertLoopOf(File.ReadAllBytes("c:\PhoneLog\conferenceTone.wav").Skip(32).ToArray(), heard, 0)
+        End Using
+    End Sub
+
+    Private Shared Sub FormFilled(ByVal app As FormRunner, ByVal name As String, ByVal condition As Func(Of String, Boolean))
+        FormRunner.WaitFor(Function()
+                               Dim value As String = app.Text(name)
+                               Return value <> "" AndAlso condition(value)
+                           End Function, name & " to be filled")
+    End Sub
+
+    ''' <summary>Reads a recording once the program has closed it.</summary>
+    Private Shared Function ReadWhenClosed(ByVal fileName As String) As Byte()
+        Dim data() As Byte = Nothing
+        FormRunner.WaitFor(Function()
+                               Try
+                                   data = File.ReadAllBytes(fileName)
+                                   Return True
+                               Catch ex As IOException
+                                   Return False
+                               End Try
+                           End Function, fileName & " to be closed")
+        Return data
+    End Function
+
+    ''' <summary>
+    ''' Asserts that data is audio played over and over, from start on (by default, from wherever
+    ''' the first byte of data stands in audio).
+    ''' </summary>
+    Private Shared Sub AssertLoopOf(ByVal audio() As Byte, ByVal data() As Byte, Optional ByVal start As Integer = -1)
+        Assert.NotEmpty(data)
+        If start < 0 Then start = Array.IndexOf(audio, data(0))
+        For index As Integer = 0 To data.Length - 1
+            Assert.Equal(audio((start + index) Mod audio.Length), data(index))
+        Next
+    End Sub
 End Class

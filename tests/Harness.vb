@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Runs Form1 as the program does, on a UI thread of its own, and closes every message box that
-''' the program shows, keeping its text in Messages.
+''' the program shows, keeping its text in Messages. Like the start command, it first puts
+''' conferenceTone.wav into c:\PhoneLog, which MONO_IOMAP=all maps into the working folder.
 ''' </summary>
 Friend Class FormRunner
     Implements IDisposable
@@ -10,7 +11,18 @@ Friend Class FormRunner
     Private ReadOnly uiThread As Thread
     Private stopped As Boolean
 
+    ''' <summary>
+    ''' Mono's Windows Forms at times fails to paint a control that two threads draw on at once
+    ''' (the program's handlers change controls from the SDK's thread). The program goes on, as a
+    ''' user would click Continue; the failure is only logged.
+    ''' </summary>
+    Shared Sub New()
+        AddHandler Application.ThreadException, Sub(sender, e) Console.Error.WriteLine(e.Exception)
+    End Sub
+
     Public Sub New()
+        Directory.CreateDirectory("c:/PhoneLog")
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "conferenceTone.wav"), "c:\PhoneLog\conferenceTone.wav", True)
         Dim closer As New Thread(AddressOf CloseMessageBoxes) With {.IsBackground = True}
         closer.Start()
         Dim shown As New ManualResetEventSlim()
@@ -26,6 +38,10 @@ Friend Class FormRunner
 
     Public Function Control(ByVal name As String) As Control
         Return Form.Controls(name)
+    End Function
+
+    Public Function Text(ByVal name As String) As String
+        Return CStr(Form.Invoke(Function() Control(name).Text))
     End Function
 
     Public Sub OnUi(ByVal action As Action)
@@ -47,6 +63,13 @@ Friend Class FormRunner
                  Control("localIpAddressTextbox").Text = "127.0.0.1"
              End Sub)
         Click("registerButton")
+    End Sub
+
+    ''' <summary>Registers and waits until both extensions are registered.</summary>
+    Public Sub RegisterBoth()
+        Register()
+        WaitForMessage("Originator registered!")
+        WaitForMessage("Recorder registered")
     End Sub
 
     Public Sub WaitForMessage(ByVal fragment As String)
@@ -75,8 +98,9 @@ Friend Class FormRunner
         While Not stopped
             For Each box As Form In OpenMessageBoxes().Where(Function(f) f.IsHandleCreated)
                 If Not lastTry.ContainsKey(box) Then
+                    Dim message As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                     SyncLock Messages
-                        Messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+                        Messages.Add(If(message Is Nothing, box.Text, CStr(message.GetValue(box))))
                     End SyncLock
                 ElseIf lastTry(box) > Date.Now.AddSeconds(-1) Then
                     Continue For
@@ -126,6 +150,15 @@ Friend Class AesStandIn
     Public ReadOnly Lines As New List(Of String)
     Private ReadOnly process As Process
 
+    ''' <summary>
+    ''' Mono's Windows Forms at times fails to paint a control that two threads draw on at once
+    ''' (the program's handlers change controls from the SDK's thread). The program goes on, as a
+    ''' user would click Continue; the failure is only logged.
+    ''' </summary>
+    Shared Sub New()
+        AddHandler Application.ThreadException, Sub(sender, e) Console.Error.WriteLine(e.Exception)
+    End Sub
+
     Public Sub New()
         Directory.CreateDirectory(Folder)
         Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AES.exe") & """ 4721 dmccuser PASSWORD 1003=PASSWORD 1025=PASSWORD") With {
@@ -142,6 +175,21 @@ Friend Class AesStandIn
 
     Public Sub Type(ByVal command As String)
         process.StandardInput.WriteLine(command)
+    End Sub
+
+    ''' <summary>
+    ''' Puts a call from 5551234 on extension 1003; its audio is 250 distinct bytes, over and over.
+    ''' </summary>
+    Public Sub CallExtension()
+        File.WriteAllBytes(Path.Combine(Folder, "caller.raw"), CallerAudio)
+        Type("call 1003 5551234 caller.raw")
+    End Sub
+
+    Public Shared ReadOnly Property CallerAudio As Byte() = Enumerable.Range(0, 250).Select(Function(b) CByte(b)).ToArray()
+
+    Public Sub HangUp()
+        Type("hangup 1003")
+        WaitForLine("ended")
     End Sub
 
     ''' <summary>Waits for a printed line that holds every fragment, and returns it.</summary>

@@ -1,13 +1,20 @@
 ' Stand-in for the AES (the DMCC server) and the phone switch behind it, which can't be had here.
 ' Run it as: AES.exe <port> <application user> <password> <extension>=<password> ...
 ' It listens on 127.0.0.1 and speaks the text-line protocol of the DMCC SDK replacement in
-' stubs/DMCC, printing each request with its answer. Typed commands: quit.
+' stubs/DMCC, printing each request with its answer. Typed commands:
+'   call <extension> <caller number> <audio file>  a connected call from the caller on the
+'       extension; the file holds the caller's 8 kHz mu-law audio, sent again and again
+'   hangup <extension>                               ends that call
+'   quit
+' What reaches the caller is appended to <extension>-heard.raw in the working folder.
 Module StandIn
     Private applicationUser As String
     Private applicationPassword As String
     Private ReadOnly stationPasswords As New Dictionary(Of String, String)
     ''' <summary>The devices that GetDeviceId has handed out, by device ID.</summary>
     Private ReadOnly stations As New Dictionary(Of String, Station)
+    Private ReadOnly calls As New List(Of PhoneCall)
+    Private lastCallId As Integer
     ''' <summary>Every request, command and event is served under this lock.</summary>
     Private ReadOnly gate As New Object()
 
@@ -26,9 +33,16 @@ Module StandIn
                             StartThread(Sub() Serve(client))
                         End While
                     End Sub)
+        StartThread(AddressOf SendMedia)
         Dim command As String = Console.ReadLine()
         While command IsNot Nothing AndAlso command.Trim() <> "quit"
-            Console.WriteLine("unknown command: " & command)
+            SyncLock gate
+                Try
+                    Console.WriteLine(Perform(command.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)))
+                Catch ex As Exception
+                    Console.WriteLine(ex.Message)
+                End Try
+            End SyncLock
             command = Console.ReadLine()
         End While
         listener.Stop()
@@ -38,6 +52,35 @@ Module StandIn
         Dim thread As New Thread(work) With {.IsBackground = True}
         thread.Start()
     End Sub
+
+    ''' <summary>
+    ''' Carries out a typed command and returns what it did.
+    ''' </summary>
+    Private Function Perform(ByVal words() As String) As String
+        If words.Length = 4 AndAlso words(0) = "call" Then
+            If calls.Any(Function(c) c.Extension = words(1)) Then Return words(1) & " already has a call"
+            Dim audio() As Byte = File.ReadAllBytes(words(3))
+            If audio.Length = 0 Then Return words(3) & " holds no audio"
+            lastCallId += 1
+            Dim phoneCall As New PhoneCall With {.Id = CStr(lastCallId), .Extension = words(1), .Caller = words(2), .Audio = audio,
+                .Heard = New FileStream(words(1) & "-heard.raw", FileMode.Append, FileAccess.Write, FileShare.Read)}
+            calls.Add(phoneCall)
+            Lamp(phoneCall, "FlashFast")
+            Return "call " & phoneCall.Id & " from " & words(2) & " to " & words(1) & " connected"
+        End If
+        If words.Length = 2 AndAlso words(0) = "hangup" Then
+            Dim phoneCall As PhoneCall = calls.FirstOrDefault(Function(c) c.Extension = words(1))
+            If phoneCall Is Nothing Then Return "no call on " & words(1)
+            Lamp(phoneCall, "FlashSlow")
+            For Each member As Station In phoneCall.Members.ToList()
+                Leave(member)
+            Next
+            calls.Remove(phoneCall)
+            phoneCall.Heard.Close()
+            Return "call " & phoneCall.Id & " ended"
+        End If
+        Return "unknown command: " & String.Join(" ", words)
+    End Function
 
     ''' <summary>
     ''' Answers each request line of one connection until ShutDown or the end of the connection,
@@ -67,6 +110,7 @@ Module StandIn
         End Try
         SyncLock gate
             For Each station As Station In stations.Values.Where(Function(s) s.Session Is session).ToList()
+                Leave(station)
                 stations.Remove(station.Id)
             Next
         End SyncLock
@@ -94,9 +138,22 @@ Module StandIn
                 Return {id}
             Case "ShutDown"
                 Return {}
+            Case "SingleStepConferenceCall"
+                Dim joining As Station = Find(f(3))
+                Dim phoneCall As PhoneCall = calls.FirstOrDefault(Function(c) c.Id = f(2))
+                If Not joining.Registered Then Throw New InvalidOperationException("Device not registered")
+                If Not joining.OnHook Then Throw New InvalidOperationException("Device is off-hook")
+                If phoneCall Is Nothing Then Throw New InvalidOperationException("Unknown connection " & f(2))
+                phoneCall.Members.Add(joining)
+                joining.InCall = phoneCall
+                SetHook(joining, False)
+                If joining.MediaMode = "Client" Then
+                    joining.Media = New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+                    Notify(joining, "MediaStartedEvent", "20", "127.0.0.1", CStr(CType(joining.Media.Client.LocalEndPoint, IPEndPoint).Port))
+                End If
+                Return {}
         End Select
-        Dim station As Station = Nothing
-        If Not stations.TryGetValue(f(2), station) Then Throw New InvalidOperationException("Unknown device " & f(2))
+        Dim station As Station = Find(f(2))
         Select Case f(1)
             Case "StartMonitor"
                 station.Monitored.UnionWith(f(3).Split(","c))
@@ -110,12 +167,110 @@ Module StandIn
                 station.RtcpPort = f(8)
                 Return {"1", "Registered"}
             Case "UnregisterTerminal"
+                Leave(station)
                 station.Registered = False
+            Case "SetHookswitchStatus"
+                If CBool(f(3)) Then Leave(station) Else SetHook(station, False)
+            Case "GetDisplay"
+                Dim phoneCall As PhoneCall = calls.FirstOrDefault(Function(c) c.Extension = station.Extension)
+                Return {If(phoneCall Is Nothing, "", "a=" & phoneCall.Caller).PadRight(40)}
+            Case "SnapshotDevice"
+                Dim snapshot As New List(Of String) From {station.Id}
+                For Each phoneCall As PhoneCall In calls.Where(Function(c) c.Extension = station.Extension OrElse c.Members.Contains(station))
+                    snapshot.Add(phoneCall.Id)
+                    snapshot.Add(String.Join(",", Enumerable.Repeat("connected", 2 + phoneCall.Members.Count)))
+                Next
+                Return snapshot.ToArray()
             Case Else
                 Throw New InvalidOperationException("Unknown request " & f(1))
         End Select
         Return {}
     End Function
+
+    Private Function Find(ByVal deviceId As String) As Station
+        Dim station As Station = Nothing
+        If Not stations.TryGetValue(deviceId, station) Then Throw New InvalidOperationException("Unknown device " & deviceId)
+        Return station
+    End Function
+
+    ''' <summary>
+    ''' The call appearance lamp of the call's extension, red, goes to the extension's monitors.
+    ''' </summary>
+    Private Sub Lamp(ByVal phoneCall As PhoneCall, ByVal mode As String)
+        For Each station As Station In stations.Values.Where(Function(s) s.Extension = phoneCall.Extension)
+            Notify(station, "LampModeEvent", "263", mode, "Red")
+        Next
+    End Sub
+
+    Private Sub SetHook(ByVal station As Station, ByVal onHook As Boolean)
+        If station.OnHook = onHook Then Return
+        station.OnHook = onHook
+        Notify(station, "HookswitchEvent", onHook.ToString())
+    End Sub
+
+    ''' <summary>
+    ''' Takes the device out of its call, ending its media, and puts it on-hook.
+    ''' </summary>
+    Private Sub Leave(ByVal station As Station)
+        If station.InCall IsNot Nothing Then
+            station.InCall.Members.Remove(station)
+            station.InCall = Nothing
+            If station.Media IsNot Nothing Then
+                station.Media.Close()
+                station.Media = Nothing
+                Notify(station, "MediaStoppedEvent")
+            End If
+        End If
+        SetHook(station, True)
+    End Sub
+
+    ''' <summary>
+    ''' Sends an event to the device's session when its monitor turned it on.
+    ''' </summary>
+    Private Sub Notify(ByVal station As Station, ByVal eventName As String, ByVal ParamArray fields() As String)
+        If Not station.Monitored.Contains(If(eventName = "RecordingStoppedEvent", "RecordingEvent", eventName)) Then Return
+        station.Session.Send({"E", station.Id, eventName}.Concat(fields).ToArray())
+        Console.WriteLine("event " & eventName & " " & String.Join(" ", fields) & " to " & station.Id)
+    End Sub
+
+    ''' <summary>
+    ''' Every 20 ms each call takes the caller's next 160 bytes to every device in it that has its
+    ''' media on the PC (MediaMode Client), as an RTP packet; what the device sends back is what the
+    ''' caller hears.
+    ''' </summary>
+    Private Sub SendMedia()
+        While True
+            Thread.Sleep(20)
+            SyncLock gate
+                For Each phoneCall As PhoneCall In calls
+                    Dim frame(159) As Byte
+                    For index As Integer = 0 To frame.Length - 1
+                        frame(index) = phoneCall.Audio(phoneCall.Position)
+                        phoneCall.Position = (phoneCall.Position + 1) Mod phoneCall.Audio.Length
+                    Next
+                    For Each member As Station In phoneCall.Members.Where(Function(m) m.Media IsNot Nothing)
+                        member.Sequence += 1
+                        Dim packet(11 + frame.Length) As Byte
+                        packet(0) = &H80 ' RTP version 2; byte 1, payload type 0, is G.711 mu-law
+                        packet(2) = CByte((member.Sequence >> 8) And &HFF)
+                        packet(3) = CByte(member.Sequence And &HFF)
+                        BitConverter.GetBytes(IPAddress.HostToNetworkOrder(member.Sequence * frame.Length)).CopyTo(packet, 4)
+                        frame.CopyTo(packet, 12)
+                        Try
+                            member.Media.Send(packet, packet.Length, member.RtpAddress, CInt(member.RtpPort))
+                        Catch ex As SocketException
+                        End Try
+                        While member.Media.Available > 0
+                            Dim sender As IPEndPoint = Nothing
+                            Dim received() As Byte = member.Media.Receive(sender)
+                            phoneCall.Heard.Write(received, 12, received.Length - 12)
+                        End While
+                    Next
+                    phoneCall.Heard.Flush()
+                Next
+            End SyncLock
+        End While
+    End Sub
 
     Private Class Session
         Public Started As Boolean
@@ -144,5 +299,20 @@ Module StandIn
         Public RtpPort As String
         Public RtcpAddress As String
         Public RtcpPort As String
+        Public OnHook As Boolean = True
+        Public InCall As PhoneCall
+        ''' <summary>The socket of the device's media while it is in a call in MediaMode Client.</summary>
+        Public Media As UdpClient
+        Public Sequence As Integer
+    End Class
+
+    Private Class PhoneCall
+        Public Id As String
+        Public Extension As String
+        Public Caller As String
+        Public Audio() As Byte
+        Public Position As Integer
+        Public Heard As FileStream
+        Public ReadOnly Members As New List(Of Station)
     End Class
 End Module
