@@ -137,6 +137,53 @@ Public Class FormTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CallIsRecordedOnTheServer()
+        Using aes As New AesStandIn(), app As New FormRunner()
+            app.Check("RecordtoPcCheckBox", False)
+            app.RegisterBoth()
+            aes.CallExtension()
+            Dim recording As String = RecordOnTheServer(aes, app)
+            app.Click("recordButton")
+            aes.WaitForLine("event RecordingStoppedEvent")
+            Assert.Equal(recording, app.Text("fileNameToBePlayed"))
+            AssertLoopOf(AesStandIn.CallerAudio, File.ReadAllBytes(recording))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RecordingIsPlayedIntoALaterCallOnTheServer()
+        Using aes As New AesStandIn(), app As New FormRunner()
+            app.Check("RecordtoPcCheckBox", False)
+            app.RegisterBoth()
+            aes.CallExtension()
+            Dim recording As String = RecordOnTheServer(aes, app)
+            aes.HangUp()
+            aes.WaitForLine("event RecordingStoppedEvent")
+            FormFilled(app, "fileNameToBePlayed", Function(name) name = recording)
+            app.Check("autoRecordCheckBox", False)
+            aes.CallExtension()
+            FormRunner.WaitFor(Function() app.Form.Invoke(Function() app.Control("playRecordingButton").Enabled), "Play Recording")
+            app.Click("playRecordingButton")
+            FormFilled(app, "playRecordingButton", Function(text) text = "Stop Playing")
+            Dim heard As String = Path.Combine(aes.Folder, "1003-heard.raw")
+            FormRunner.WaitFor(Function() New FileInfo(heard).Length >= 1600, "the caller to hear the recording")
+            app.Click("playRecordingButton")
+            aes.WaitForLine("StopPlaying 1025:")
+            FormFilled(app, "playRecordingButton", Function(text) text = "Play Recording")
+            Dim played() As Byte = File.ReadAllBytes(heard)
+            Assert.Equal(File.ReadAllBytes(recording).Take(played.Length), played)
+        End Using
+    End Sub
+
+    ''' <summary>Waits for the server's recording of the call to hold a second of audio.</summary>
+    Private Shared Function RecordOnTheServer(ByVal aes As AesStandIn, ByVal app As FormRunner) As String
+        FormFilled(app, "recordedFileName", Function(name) name.StartsWith(Path.Combine(aes.Folder, "recordings", "1025-")))
+        Dim recording As String = app.Text("recordedFileName")
+        FormRunner.WaitFor(Function() New FileInfo(recording).Length >= 8000, "a second of recording")
+        Return recording
+    End Function
+
     Private Shared Sub FormFilled(ByVal app As FormRunner, ByVal name As String, ByVal condition As Func(Of String, Boolean))
         FormRunner.WaitFor(Function()
                                Dim value As String = app.Text(name)

@@ -6,7 +6,8 @@
 '       extension; the file holds the caller's 8 kHz mu-law audio, sent again and again
 '   hangup <extension>                               ends that call
 '   quit
-' What reaches the caller is appended to <extension>-heard.raw in the working folder.
+' What reaches the caller is appended to <extension>-heard.raw in the working folder; recordings
+' on the server go to its folder recordings.
 Module StandIn
     Private applicationUser As String
     Private applicationPassword As String
@@ -15,6 +16,7 @@ Module StandIn
     Private ReadOnly stations As New Dictionary(Of String, Station)
     Private ReadOnly calls As New List(Of PhoneCall)
     Private lastCallId As Integer
+    Private lastRecording As Integer
     ''' <summary>Every request, command and event is served under this lock.</summary>
     Private ReadOnly gate As New Object()
 
@@ -171,6 +173,28 @@ Module StandIn
                 station.Registered = False
             Case "SetHookswitchStatus"
                 If CBool(f(3)) Then Leave(station) Else SetHook(station, False)
+            Case "StartRecording"
+                If station.InCall Is Nothing Then Throw New InvalidOperationException("Device is not in a call")
+                If station.Recording IsNot Nothing Then Throw New InvalidOperationException("Device is already recording")
+                Directory.CreateDirectory("recordings")
+                Dim fileName As String
+                Do
+                    lastRecording += 1
+                    fileName = Path.GetFullPath(Path.Combine("recordings", station.Extension & "-" & lastRecording & ".raw"))
+                Loop While File.Exists(fileName)
+                station.Recording = File.Create(fileName)
+                Notify(station, "RecordingEvent", fileName)
+            Case "StopRecording"
+                StopRecording(station)
+            Case "StartPlaying"
+                If station.InCall Is Nothing Then Throw New InvalidOperationException("Device is not in a call")
+                Dim missing As String = f.Skip(3).FirstOrDefault(Function(fileName) Not File.Exists(fileName))
+                If missing IsNot Nothing Then Throw New InvalidOperationException("No file " & missing)
+                StopPlaying(station)
+                station.Playlist = New Queue(Of String)(f.Skip(3))
+                Notify(station, "PlayingEvent")
+            Case "StopPlaying"
+                StopPlaying(station)
             Case "GetDisplay"
                 Dim phoneCall As PhoneCall = calls.FirstOrDefault(Function(c) c.Extension = station.Extension)
                 Return {If(phoneCall Is Nothing, "", "a=" & phoneCall.Caller).PadRight(40)}
@@ -215,6 +239,8 @@ Module StandIn
         If station.InCall IsNot Nothing Then
             station.InCall.Members.Remove(station)
             station.InCall = Nothing
+            StopRecording(station)
+            StopPlaying(station)
             If station.Media IsNot Nothing Then
                 station.Media.Close()
                 station.Media = Nothing
@@ -222,6 +248,21 @@ Module StandIn
             End If
         End If
         SetHook(station, True)
+    End Sub
+
+    Private Sub StopRecording(ByVal station As Station)
+        If station.Recording Is Nothing Then Return
+        station.Recording.Close()
+        station.Recording = Nothing
+        Notify(station, "RecordingStoppedEvent")
+    End Sub
+
+    Private Sub StopPlaying(ByVal station As Station)
+        If station.Playlist Is Nothing Then Return
+        station.Player?.Close()
+        station.Player = Nothing
+        station.Playlist = Nothing
+        Notify(station, "PlayingStoppedEvent")
     End Sub
 
     ''' <summary>
@@ -234,9 +275,9 @@ Module StandIn
     End Sub
 
     ''' <summary>
-    ''' Every 20 ms each call takes the caller's next 160 bytes to every device in it that has its
-    ''' media on the PC (MediaMode Client), as an RTP packet; what the device sends back is what the
-    ''' caller hears.
+    ''' Every 20 ms each call takes the caller's next 160 bytes to every device in it: as RTP to a
+    ''' device that has its media on the PC (MediaMode Client), and into the recording of a device
+    ''' that records on the server. What the devices send back or play is what the caller hears.
     ''' </summary>
     Private Sub SendMedia()
         While True
@@ -248,28 +289,60 @@ Module StandIn
                         frame(index) = phoneCall.Audio(phoneCall.Position)
                         phoneCall.Position = (phoneCall.Position + 1) Mod phoneCall.Audio.Length
                     Next
-                    For Each member As Station In phoneCall.Members.Where(Function(m) m.Media IsNot Nothing)
-                        member.Sequence += 1
-                        Dim packet(11 + frame.Length) As Byte
-                        packet(0) = &H80 ' RTP version 2; byte 1, payload type 0, is G.711 mu-law
-                        packet(2) = CByte((member.Sequence >> 8) And &HFF)
-                        packet(3) = CByte(member.Sequence And &HFF)
-                        BitConverter.GetBytes(IPAddress.HostToNetworkOrder(member.Sequence * frame.Length)).CopyTo(packet, 4)
-                        frame.CopyTo(packet, 12)
-                        Try
-                            member.Media.Send(packet, packet.Length, member.RtpAddress, CInt(member.RtpPort))
-                        Catch ex As SocketException
-                        End Try
-                        While member.Media.Available > 0
-                            Dim sender As IPEndPoint = Nothing
-                            Dim received() As Byte = member.Media.Receive(sender)
-                            phoneCall.Heard.Write(received, 12, received.Length - 12)
-                        End While
+                    For Each member As Station In phoneCall.Members
+                        If member.Media IsNot Nothing Then SendRtp(member, frame, phoneCall.Heard)
+                        member.Recording?.Write(frame, 0, frame.Length)
+                        If member.Playlist IsNot Nothing Then Play(member, phoneCall.Heard)
                     Next
                     phoneCall.Heard.Flush()
                 Next
             End SyncLock
         End While
+    End Sub
+
+    Private Sub SendRtp(ByVal station As Station, ByVal frame() As Byte, ByVal heard As FileStream)
+        station.Sequence += 1
+        Dim packet(11 + frame.Length) As Byte
+        packet(0) = &H80 ' RTP version 2; byte 1, payload type 0, is G.711 mu-law
+        packet(2) = CByte((station.Sequence >> 8) And &HFF)
+        packet(3) = CByte(station.Sequence And &HFF)
+        BitConverter.GetBytes(IPAddress.HostToNetworkOrder(station.Sequence * frame.Length)).CopyTo(packet, 4)
+        frame.CopyTo(packet, 12)
+        Try
+            station.Media.Send(packet, packet.Length, station.RtpAddress, CInt(station.RtpPort))
+        Catch ex As SocketException
+        End Try
+        While station.Media.Available > 0
+            Dim sender As IPEndPoint = Nothing
+            Dim received() As Byte = station.Media.Receive(sender)
+            heard.Write(received, 12, received.Length - 12)
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' Plays the next 160 bytes of the device's files, each after its 32-byte .snd header if it
+    ''' has one; when the files are done, playing stops.
+    ''' </summary>
+    Private Sub Play(ByVal station As Station, ByVal heard As FileStream)
+        Dim frame(159) As Byte
+        Dim count As Integer = 0
+        While count < frame.Length
+            If station.Player Is Nothing Then
+                If station.Playlist.Count = 0 Then Exit While
+                station.Player = File.OpenRead(station.Playlist.Dequeue())
+                Dim magic(3) As Byte
+                station.Player.Read(magic, 0, magic.Length)
+                station.Player.Position = If(Text.Encoding.ASCII.GetString(magic) = ".snd", 32, 0)
+            End If
+            Dim read As Integer = station.Player.Read(frame, count, frame.Length - count)
+            If read = 0 Then
+                station.Player.Close()
+                station.Player = Nothing
+            End If
+            count += read
+        End While
+        heard.Write(frame, 0, count)
+        If count < frame.Length Then StopPlaying(station)
     End Sub
 
     Private Class Session
@@ -304,6 +377,10 @@ Module StandIn
         ''' <summary>The socket of the device's media while it is in a call in MediaMode Client.</summary>
         Public Media As UdpClient
         Public Sequence As Integer
+        Public Recording As FileStream
+        ''' <summary>The files still to play while the device plays into its call.</summary>
+        Public Playlist As Queue(Of String)
+        Public Player As FileStream
     End Class
 
     Private Class PhoneCall
