@@ -176,6 +176,26 @@ Public Class FormTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PcRecordingIsOpenedInTheMediaPlayer()
+        Dim player As String = "/Program Files/Windows Media Player/wmplayer.exe "
+        Directory.CreateDirectory(Path.GetDirectoryName(player))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "wmplayer.exe"), player, True)
+        File.Delete("wmplayer.log")
+        Using aes As New AesStandIn(), app As New FormRunner()
+            app.RegisterBoth()
+            aes.CallExtension()
+            FormFilled(app, "recordedFileSizeTextBox", Function(size) CInt(size) >= 1600)
+            aes.HangUp()
+            FormFilled(app, "fileNameToBePlayed", Function(name) name.EndsWith(".wav"))
+            Dim recording As String = app.Text("fileNameToBePlayed")
+            Dim bytes As Integer = ReadWhenClosed(recording).Length
+            app.Click("playRecordingButton")
+            FormRunner.WaitFor(Function() File.Exists("wmplayer.log") AndAlso File.ReadAllText("wmplayer.log").EndsWith(vbLf), "the media player")
+            Assert.Equal(recording.Replace("\", "/") & " " & bytes & " bytes " & ((bytes - 32) / 8000).ToString("0.00", CultureInfo.InvariantCulture) & " seconds" & vbLf, File.ReadAllText("wmplayer.log"))
+        End Using
+    End Sub
+
     ''' <summary>Waits for the server's recording of the call to hold a second of audio.</summary>
     Private Shared Function RecordOnTheServer(ByVal aes As AesStandIn, ByVal app As FormRunner) As String
         FormFilled(app, "recordedFileName", Function(name) name.StartsWith(Path.Combine(aes.Folder, "recordings", "1025-")))
