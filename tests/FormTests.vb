@@ -93,9 +93,7 @@ Public Class FormTests
     <Fact>
     Public Sub CallIsRecordedToThePcAutomatically()
         Using aes As New AesStandIn(), app As New FormRunner()
-            app.RegisterBoth()
-            aes.CallExtension()
-            FormFilled(app, "recordedFileSizeTextBox", Function(size) CInt(size) >= 1600)
+            RecordToThePc(aes, app)
             aes.HangUp()
             FormFilled(app, "fileNameToBePlayed", Function(name) name.StartsWith("c:\PhoneLog\") AndAlso name.EndsWith("_5551234.wav"))
             Dim recording() As Byte = ReadWhenClosed(app.Text("fileNameToBePlayed"))
@@ -126,13 +124,9 @@ Public Class FormTests
             app.Check("playToneCheckbox", True)
             app.RegisterBoth()
             aes.CallExtension()
-            Dim heardFile As New FileInfo(Path.Combine(aes.Folder, "1003-heard.raw"))
-            FormRunner.WaitFor(Function()
-                                   heardFile.Refresh()
-                                   Return heardFile.Exists AndAlso heardFile.Length >= 1600
-                               End Function, "the caller to hear the tone")
+            Dim heardFile As String = aes.WaitUntilHeard()
             aes.HangUp()
-            Dim heard() As Byte = File.ReadAllBytes(heardFile.FullName)
+            Dim heard() As Byte = File.ReadAllBytes(heardFile)
             AssertLoopOf(File.ReadAllBytes("c:\PhoneLog\conferenceTone.wav").Skip(32).ToArray(), heard, 0)
         End Using
     End Sub
@@ -140,9 +134,6 @@ Public Class FormTests
     <Fact>
     Public Sub CallIsRecordedOnTheServer()
         Using aes As New AesStandIn(), app As New FormRunner()
-            app.Check("RecordtoPcCheckBox", False)
-            app.RegisterBoth()
-            aes.CallExtension()
             Dim recording As String = RecordOnTheServer(aes, app)
             app.Click("recordButton")
             aes.WaitForLine("event RecordingStoppedEvent")
@@ -154,9 +145,6 @@ Public Class FormTests
     <Fact>
     Public Sub RecordingIsPlayedIntoALaterCallOnTheServer()
         Using aes As New AesStandIn(), app As New FormRunner()
-            app.Check("RecordtoPcCheckBox", False)
-            app.RegisterBoth()
-            aes.CallExtension()
             Dim recording As String = RecordOnTheServer(aes, app)
             aes.HangUp()
             aes.WaitForLine("event RecordingStoppedEvent")
@@ -166,8 +154,7 @@ Public Class FormTests
             FormRunner.WaitFor(Function() app.Form.Invoke(Function() app.Control("playRecordingButton").Enabled), "Play Recording")
             app.Click("playRecordingButton")
             FormFilled(app, "playRecordingButton", Function(text) text = "Stop Playing")
-            Dim heard As String = Path.Combine(aes.Folder, "1003-heard.raw")
-            FormRunner.WaitFor(Function() New FileInfo(heard).Length >= 1600, "the caller to hear the recording")
+            Dim heard As String = aes.WaitUntilHeard()
             app.Click("playRecordingButton")
             aes.WaitForLine("StopPlaying 1025:")
             FormFilled(app, "playRecordingButton", Function(text) text = "Play Recording")
@@ -183,9 +170,7 @@ Public Class FormTests
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "wmplayer.exe"), player, True)
         File.Delete("wmplayer.log")
         Using aes As New AesStandIn(), app As New FormRunner()
-            app.RegisterBoth()
-            aes.CallExtension()
-            FormFilled(app, "recordedFileSizeTextBox", Function(size) CInt(size) >= 1600)
+            RecordToThePc(aes, app)
             aes.HangUp()
             FormFilled(app, "fileNameToBePlayed", Function(name) name.EndsWith(".wav"))
             Dim recording As String = app.Text("fileNameToBePlayed")
@@ -196,13 +181,26 @@ Public Class FormTests
         End Using
     End Sub
 
-    ''' <summary>Waits for the server's recording of the call to hold a second of audio.</summary>
+    ''' <summary>
+    ''' Registers to record on the server, puts a call on 1003 and waits for its recording to hold
+    ''' a second of audio.
+    ''' </summary>
     Private Shared Function RecordOnTheServer(ByVal aes As AesStandIn, ByVal app As FormRunner) As String
+        app.Check("RecordtoPcCheckBox", False)
+        app.RegisterBoth()
+        aes.CallExtension()
         FormFilled(app, "recordedFileName", Function(name) name.StartsWith(Path.Combine(aes.Folder, "recordings", "1025-")))
         Dim recording As String = app.Text("recordedFileName")
         FormRunner.WaitFor(Function() New FileInfo(recording).Length >= 8000, "a second of recording")
         Return recording
     End Function
+
+    ''' <summary>Registers, puts a call on 1003 and waits for 1600 bytes of it on the PC.</summary>
+    Private Shared Sub RecordToThePc(ByVal aes As AesStandIn, ByVal app As FormRunner)
+        app.RegisterBoth()
+        aes.CallExtension()
+        FormFilled(app, "recordedFileSizeTextBox", Function(size) CInt(size) >= 1600)
+    End Sub
 
     Private Shared Sub FormFilled(ByVal app As FormRunner, ByVal name As String, ByVal condition As Func(Of String, Boolean))
         FormRunner.WaitFor(Function()

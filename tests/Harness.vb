@@ -187,6 +187,13 @@ Friend Class AesStandIn
 
     Public Shared ReadOnly Property CallerAudio As Byte() = Enumerable.Range(0, 250).Select(Function(b) CByte(b)).ToArray()
 
+    ''' <summary>Waits until the caller has heard 1600 bytes, and returns the file that holds them.</summary>
+    Public Function WaitUntilHeard() As String
+        Dim heard As String = Path.Combine(Folder, "1003-heard.raw")
+        FormRunner.WaitFor(Function() File.Exists(heard) AndAlso New FileInfo(heard).Length >= 1600, "the caller to hear 1600 bytes")
+        Return heard
+    End Function
+
     Public Sub HangUp()
         Type("hangup 1003")
         WaitForLine("ended")
@@ -202,14 +209,6 @@ Friend Class AesStandIn
                                Return found IsNot Nothing
                            End Function, "the stand-in to print " & String.Join(" ", fragments))
         Return found
-    End Function
-
-    Private Shared Function OpenMessageBoxes() As Form()
-        Try
-            Return Application.OpenForms.Cast(Of Form)().Where(Function(f) Not TypeOf f Is Form1).ToArray()
-        Catch ex As InvalidOperationException
-            Return OpenMessageBoxes()
-        End Try
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
