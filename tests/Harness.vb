@@ -44,6 +44,10 @@ Friend Class FormRunner
         Return CStr(Form.Invoke(Function() Control(name).Text))
     End Function
 
+    Public Function Enabled(ByVal name As String) As Boolean
+        Return CBool(Form.Invoke(Function() Control(name).Enabled))
+    End Function
+
     Public Sub OnUi(ByVal action As Action)
         Form.Invoke(action)
     End Sub
