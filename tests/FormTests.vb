@@ -127,7 +127,7 @@ Public Class FormTests
             Dim heardFile As String = aes.WaitUntilHeard()
             aes.HangUp()
             Dim heard() As Byte = File.ReadAllBytes(heardFile)
-            AssertLoopOf(File.ReadAllBytes("c:\PhoneLog\conferenceTone.wav").Skip(32).ToArray(), heard, 0)
+            AssertLoopOf(ReadWhenClosed("c:\PhoneLog\conferenceTone.wav").Skip(32).ToArray(), heard, 0)
         End Using
     End Sub
 
@@ -151,6 +151,7 @@ Public Class FormTests
             FormFilled(app, "fileNameToBePlayed", Function(name) name = recording)
             app.Check("autoRecordCheckBox", False)
             aes.CallExtension()
+            aes.WaitForLine("call 2 from 5551234 to 1003 connected")
             FormRunner.WaitFor(Function() app.Enabled("playRecordingButton"), "Play Recording")
             app.Click("playRecordingButton")
             FormFilled(app, "playRecordingButton", Function(text) text = "Stop Playing")

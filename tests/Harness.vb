@@ -26,14 +26,21 @@ Friend Class FormRunner
         Dim closer As New Thread(AddressOf CloseMessageBoxes) With {.IsBackground = True}
         closer.Start()
         Dim shown As New ManualResetEventSlim()
+        ' The test host drops what other threads throw, so the UI thread keeps it for the failure;
+        ' and it runs in the background, so that a window that hangs never keeps the run alive.
+        Dim failure As Exception = Nothing
         uiThread = New Thread(Sub()
-                                  Form = New Form1()
-                                  AddHandler Form.Shown, Sub() shown.Set()
-                                  Application.Run(Form)
-                              End Sub)
+                                  Try
+                                      Form = New Form1()
+                                      AddHandler Form.Shown, Sub() shown.Set()
+                                      Application.Run(Form)
+                                  Catch ex As Exception
+                                      failure = ex
+                                  End Try
+                              End Sub) With {.IsBackground = True}
         uiThread.SetApartmentState(ApartmentState.STA)
         uiThread.Start()
-        Assert.True(shown.Wait(30000), "the window did not open")
+        Assert.True(shown.Wait(30000), "the window did not open " & If(failure Is Nothing, "", failure.ToString()))
     End Sub
 
     Public Function Control(ByVal name As String) As Control
@@ -41,15 +48,27 @@ Friend Class FormRunner
     End Function
 
     Public Function Text(ByVal name As String) As String
-        Return CStr(Form.Invoke(Function() Control(name).Text))
+        Return OnUi(Function() Control(name).Text)
     End Function
 
     Public Function Enabled(ByVal name As String) As Boolean
-        Return CBool(Form.Invoke(Function() Control(name).Enabled))
+        Return OnUi(Function() Control(name).Enabled)
+    End Function
+
+    ''' <summary>
+    ''' Runs read on the UI thread and returns its result; fails when the window does not answer.
+    ''' </summary>
+    Public Function OnUi(Of T)(ByVal read As Func(Of T)) As T
+        Dim result As IAsyncResult = Form.BeginInvoke(read)
+        Assert.True(result.AsyncWaitHandle.WaitOne(30000), "the window did not answer")
+        Return CType(Form.EndInvoke(result), T)
     End Function
 
     Public Sub OnUi(ByVal action As Action)
-        Form.Invoke(action)
+        OnUi(Function()
+                 action()
+                 Return True
+             End Function)
     End Sub
 
     Public Sub Click(ByVal name As String)
@@ -127,18 +146,20 @@ Friend Class FormRunner
         End Try
     End Function
 
-    ''' <summary>Closes the window as soon as no message box is open, as a user would.</summary>
+    ''' <summary>
+    ''' Closes the window as soon as no message box is open, as a user would, and again each
+    ''' second until its thread has ended.
+    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         WaitFor(Function()
                     If OpenMessageBoxes().Length = 0 Then
                         Try
-                            OnUi(AddressOf Form.Close)
+                            Form.BeginInvoke(New Action(AddressOf Form.Close))
                         Catch ex As InvalidOperationException
                         End Try
                     End If
-                    Return Form.IsDisposed
+                    Return uiThread.Join(1000)
                 End Function, "the window to close")
-        uiThread.Join(30000)
         stopped = True
     End Sub
 End Class
@@ -153,15 +174,6 @@ Friend Class AesStandIn
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "aes-" & Guid.NewGuid().ToString("N"))
     Public ReadOnly Lines As New List(Of String)
     Private ReadOnly process As Process
-
-    ''' <summary>
-    ''' Mono's Windows Forms at times fails to paint a control that two threads draw on at once
-    ''' (the program's handlers change controls from the SDK's thread). The program goes on, as a
-    ''' user would click Continue; the failure is only logged.
-    ''' </summary>
-    Shared Sub New()
-        AddHandler Application.ThreadException, Sub(sender, e) Console.Error.WriteLine(e.Exception)
-    End Sub
 
     Public Sub New()
         Directory.CreateDirectory(Folder)
