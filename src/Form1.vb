@@ -156,6 +156,7 @@ Partial Friend Class Form1
                 MessageBox.Show("Start Application Failed")
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -641,7 +642,7 @@ Partial Friend Class Form1
             recordedFileSizeTextBox.Enabled = False
             ' shuttingDown is set before the sockets are closed. Closing makes a blocked Receive
             ' throw, and the receiver loops exit only if they then find shuttingDown already True.
-            ' The RTCP loop swallows that exception and relies on this flag alone.
+            ' Both loops swallow that exception and rely on this flag alone.
             shuttingDown = True
             Try
                 If rtpReceiver IsNot Nothing Then
@@ -745,6 +746,7 @@ Partial Friend Class Form1
                         ' Read a single packet of RTP data in the current buffer
                         rtpPacket = rtpReceiver.Receive(remoteEndPoint)
                     Catch
+                        Continue While
                     End Try
 
                     Dim rtpPacketIndex As Integer
@@ -792,10 +794,9 @@ Partial Friend Class Form1
 
                     recordedFileSizeTextBox.Text = String.Format("{0}", packetcount)
                 Catch ex As Exception
-                    ' This is also the normal way out once stopMediaThreads closes rtpReceiver.
-                    ' Receive throws, the inner Catch leaves rtpPacket as Nothing, and reading its
-                    ' Length throws here. The loop then ends and the Finally below closes the
-                    ' file.
+                    ' A failed receive goes back to the While, which ends once stopMediaThreads
+                    ' has set shuttingDown. Any other failure ends the loop here, and the Finally
+                    ' below closes the file.
                     Exit While
                 Finally
                 End Try
@@ -1010,11 +1011,12 @@ Partial Friend Class Form1
     End Sub
 
     ''' <summary>
-    ''' Registrations are released before the session is shut down. Exceptions are ignored, for
-    ''' example when no device was ever created.
+    ''' A recording in progress is stopped, and registrations are released before the session is
+    ''' shut down. Exceptions are ignored, for example when no device was ever created.
     ''' </summary>
     Private Sub Form1_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Try
+            If currentlyRecording Then stopMediaThreads()
             ' Close the recording terminal registration session in AES
             recordingDevice.getPhone.UnregisterTerminal(Nothing)
 
@@ -1074,7 +1076,7 @@ Partial Friend Class Form1
                 message = message & localhostInfo.AddressList(index).ToString() & " "
             Next
             message = message & " ). "
-            toolTip1.SetToolTip(localIpAddressTextbox, toolTip1.GetToolTip(localIpAddressTextbox) + message)
+            toolTip1.SetToolTip(localIpAddressTextbox, toolTip1.GetToolTip(localIpAddressTextbox).Replace(message, "") + message)
         End If
     End Sub
 End Class

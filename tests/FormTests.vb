@@ -88,6 +88,15 @@ Public Class FormTests
             aes.WaitForLine("ShutDown ApplicationShuttingDown", "-> ok")
             aes.WaitForLine("session ended")
         End Using
+        ' Closed while recording to the PC, once the server has gone: the recording is closed.
+        Dim recording As String
+        Using app As New FormRunner()
+            Using aes As New AesStandIn()
+                RecordToThePc(aes, app)
+            End Using
+            recording = app.Text("recordedFileName")
+        End Using
+        AssertLoopOf(AesStandIn.CallerAudio, ReadWhenClosed(recording).Skip(32).ToArray())
     End Sub
 
     <Fact>
