@@ -221,13 +221,13 @@ Partial Friend Class Form1
                 ' Make sure that every connection of the call is in the connected state.
                 ' If another state is found then wait and request a new snapshot without
                 ' proceeding to the rest of the processing.
-                Dim iterator As Integer
-                Dim iterator2 As Integer
-                For iterator = 0 To e.getDeviceInfoList.Count - 1
-                    Dim deviceInfo As ThirdPartyCallController.SnapshotDeviceResponseArgs.DeviceInfo = e.getDeviceInfoList(iterator)
-                    For iterator2 = 0 To deviceInfo.getLocalConnectionStateList.Count - 1
-                        If deviceInfo.getLocalConnectionStateList(iterator2).ToString = "null" Then Continue For
-                        If deviceInfo.getLocalConnectionStateList(iterator2).ToString <> "connected" Then
+                Dim deviceIndex As Integer
+                Dim stateIndex As Integer
+                For deviceIndex = 0 To e.getDeviceInfoList.Count - 1
+                    Dim deviceInfo As ThirdPartyCallController.SnapshotDeviceResponseArgs.DeviceInfo = e.getDeviceInfoList(deviceIndex)
+                    For stateIndex = 0 To deviceInfo.getLocalConnectionStateList.Count - 1
+                        If deviceInfo.getLocalConnectionStateList(stateIndex).ToString = "null" Then Continue For
+                        If deviceInfo.getLocalConnectionStateList(stateIndex).ToString <> "connected" Then
                             Thread.Sleep(1000)
                             ' A connection that is neither "null" nor "connected" blocks this
                             ' event thread for one second and requests a fresh snapshot. The
@@ -283,13 +283,13 @@ Partial Friend Class Form1
         ' we asynchronously invoke any Phone or Media functions.
         ' 
         If (fileNameToBePlayed.Text <> "") Then
-            Dim listOfSongs As New List(Of String)
+            Dim filesToPlay As New List(Of String)
 
-            listOfSongs.Add(fileNameToBePlayed.Text)
+            filesToPlay.Add(fileNameToBePlayed.Text)
 
             Dim playRepeatInfo As New Media.PlayRepeatInfo
 
-            recordingDevice.getPhone.getMedia.StartPlaying(listOfSongs, False, playRepeatInfo, Nothing)
+            recordingDevice.getPhone.getMedia.StartPlaying(filesToPlay, False, playRepeatInfo, Nothing)
         Else
             recordButton.Text = "Stop Recording"
             If (RecordtoPcCheckBox.Checked = False) Then
@@ -360,7 +360,7 @@ Partial Friend Class Form1
             AddHandler recordingDevice.getPhone.getMedia.OnMediaStartedEvent, AddressOf getMedia_OnMediaStartedEvent
             AddHandler recordingDevice.getPhone.getMedia.OnMediaStoppedEvent, AddressOf getMedia_OnMediaStoppedEvent
 
-            AddHandler recordingDevice.getPhone.OnHookswitchUpdatedEvent, AddressOf PhoneServicesClass_OnHookswitchUpdatedEvent
+            AddHandler recordingDevice.getPhone.OnHookswitchUpdatedEvent, AddressOf recordingDevice_getPhone_OnHookswitchUpdatedEvent
 
             ' Then asynchronously request the DMCC deviceId for the recording extension. The same extension 
             ' must be resident at the CM nodeId specified.
@@ -465,7 +465,7 @@ Partial Friend Class Form1
     ''' Keeps recorderOnHook in step with the recorder. The snapshot handler sets up no recording
     ''' while it is False.
     ''' </summary>
-    Private Sub PhoneServicesClass_OnHookswitchUpdatedEvent(ByVal sender As Object, ByVal e As Phone.HookswitchUpdatedEventArgs)
+    Private Sub recordingDevice_getPhone_OnHookswitchUpdatedEvent(ByVal sender As Object, ByVal e As Phone.HookswitchUpdatedEventArgs)
         recorderOnHook = e.getOnHookState
     End Sub
 
@@ -564,17 +564,17 @@ Partial Friend Class Form1
             ownerDevice.getPhone.StartMonitor(phoneEvents, "Phone")
 
             ' Now request registration of the deviceId as a softphone extension.
-            Dim phoneOperations As New Phone.LoginInfo
-            Dim mediaOperations As New Phone.MediaInfo
+            Dim loginInfo As New Phone.LoginInfo
+            Dim mediaInfo As New Phone.MediaInfo
 
-            phoneOperations.ExtensionPassword = password.Text
+            loginInfo.ExtensionPassword = password.Text
 
-            phoneOperations.ForceLogin = True
+            loginInfo.ForceLogin = True
 
             '  For simplicity do not allow any sound to be played at the monitored extension.
-            mediaOperations.MediaControl = Media.MediaMode.None
+            mediaInfo.MediaControl = Media.MediaMode.None
 
-            ownerDevice.getPhone.RegisterTerminal(phoneOperations, mediaOperations, extension.Text)
+            ownerDevice.getPhone.RegisterTerminal(loginInfo, mediaInfo, extension.Text)
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
@@ -678,7 +678,7 @@ Partial Friend Class Form1
     Public Sub rtpReceiverThread()
 
         Dim binaryWriter As BinaryWriter = Nothing
-        Dim packetcount As Integer = 0
+        Dim recordedByteCount As Integer = 0
         Try
             'open the recorded file for writing
             Try
@@ -758,10 +758,9 @@ Partial Friend Class Form1
                     '
                     For rtpPacketIndex = 0 To rtpPacket.Length - 1
                         ' Bytes 0 to 11 are neither written nor replaced. A 172-byte packet puts
-                        ' 160 bytes in the file and adds 160 to packetcount, so packetcount counts
-                        ' payload bytes, not packets.
+                        ' 160 bytes in the file and adds 160 to recordedByteCount.
                         If (rtpPacketIndex >= 12) Then
-                            packetcount = packetcount + 1
+                            recordedByteCount = recordedByteCount + 1
                             ' Each payload byte is written to the file first and then replaced
                             ' with the next byte of conferenceTone.wav. The packet sent back keeps
                             ' its RTP header but carries tone audio.
@@ -792,7 +791,7 @@ Partial Friend Class Form1
                     ' recording so it is also useful for tracking progress, without
                     ' the need to invoke custom code for that purpose.
 
-                    recordedFileSizeTextBox.Text = String.Format("{0}", packetcount)
+                    recordedFileSizeTextBox.Text = String.Format("{0}", recordedByteCount)
                 Catch ex As Exception
                     ' A failed receive goes back to the While, which ends once stopMediaThreads
                     ' has set shuttingDown. Any other failure ends the loop here, and the Finally
@@ -892,12 +891,12 @@ Partial Friend Class Form1
             recordingDevice.getPhone.getMedia.StartMonitor(mediaEvents, "Media")
             Try
                 ' Now request registration of the deviceId as a softphone extension.
-                Dim phoneOperations As New Phone.LoginInfo
-                Dim mediaOperations As New Phone.MediaInfo
+                Dim loginInfo As New Phone.LoginInfo
+                Dim mediaInfo As New Phone.MediaInfo
 
-                phoneOperations.ExtensionPassword = recordingPassword.Text
+                loginInfo.ExtensionPassword = recordingPassword.Text
 
-                phoneOperations.ForceLogin = True
+                loginInfo.ForceLogin = True
 
                 '
                 ' If RTP is to be sent directly to the same PC where the SDK application is running
@@ -907,13 +906,13 @@ Partial Friend Class Form1
                     ' Since we wish to record directly on a file on the PC this application is running on
                     ' let's indicate the ip address of the current NIC and the RTP and RTCP ports
                     ' the audio is to be received on.
-                    mediaOperations.RtcpIpAddress = localIpAddressTextbox.Text
+                    mediaInfo.RtcpIpAddress = localIpAddressTextbox.Text
                     ' These are the ports the receiver threads bind, 4726 and 4725 by default;
                     ' change them together.
-                    mediaOperations.RtcpIpPort = String.Format("{0}", rtcpPort)
+                    mediaInfo.RtcpIpPort = String.Format("{0}", rtcpPort)
 
-                    mediaOperations.RtpIpAddress = localIpAddressTextbox.Text
-                    mediaOperations.RtpIpPort = String.Format("{0}", rtpPort)
+                    mediaInfo.RtpIpAddress = localIpAddressTextbox.Text
+                    mediaInfo.RtpIpPort = String.Format("{0}", rtpPort)
 
                     ' Networks and Caveats
                     ' We explicitly set a codec here - to avoid potential problems with failure of "loose 
@@ -921,18 +920,18 @@ Partial Friend Class Form1
                     ' network elements. Defining the codec provides the necessary bandwidth reservation
                     ' "up - front" during the call setup phase.
 
-                    mediaOperations.CodecList = New List(Of String)
+                    mediaInfo.CodecList = New List(Of String)
                     ' g711U is the only codec offered.
-                    mediaOperations.CodecList.Add("g711U")
+                    mediaInfo.CodecList.Add("g711U")
 
-                    mediaOperations.MediaControl = Media.MediaMode.Client
+                    mediaInfo.MediaControl = Media.MediaMode.Client
                 Else
                     ' The media is handled on the server.
 
-                    mediaOperations.MediaControl = Media.MediaMode.Server
+                    mediaInfo.MediaControl = Media.MediaMode.Server
                 End If
 
-                recordingDevice.getPhone.RegisterTerminal(phoneOperations, mediaOperations, extension.Text)
+                recordingDevice.getPhone.RegisterTerminal(loginInfo, mediaInfo, extension.Text)
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
             End Try
