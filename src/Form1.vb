@@ -329,7 +329,7 @@ Partial Friend Class Form1
             ' Start by first asynchronously requesting the DMCC deviceId for "Our extension". The same extension 
             ' must be resident at the CM nodeId specified.
             ' 
-            Dim temp As Integer = ownerDevice.GetDeviceId(extension.Text, cmIpAddr.Text, "", False, ownerDevice)
+            ownerDevice.GetDeviceId(extension.Text, cmIpAddr.Text, "", False, ownerDevice)
 
             ' Generic parameters (ServiceProvider param and AES Ip Address) are not needed when
             ' getting a new device.
@@ -365,7 +365,7 @@ Partial Friend Class Form1
             ' Then asynchronously request the DMCC deviceId for the recording extension. The same extension 
             ' must be resident at the CM nodeId specified.
             ' 
-            temp = recordingDevice.GetDeviceId(recordingExtension.Text, cmIpAddr.Text, "", False, recordingDevice)
+            recordingDevice.GetDeviceId(recordingExtension.Text, cmIpAddr.Text, "", False, recordingDevice)
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
@@ -797,7 +797,6 @@ Partial Friend Class Form1
                     ' has set shuttingDown. Any other failure ends the loop here, and the Finally
                     ' below closes the file.
                     Exit While
-                Finally
                 End Try
             End While
             'this section releases instantiated object and closes the file. 
@@ -838,14 +837,13 @@ Partial Friend Class Form1
                     ' After stopMediaThreads closes the socket, Receive throws and is ignored, and
                     ' the loop ends on the shuttingDown check. RTCP packets are read and
                     ' discarded, and nothing is sent back.
-                    Dim rtcpPacket As Byte() = rtcpReceiver.Receive(remoteEndPoint)
+                    rtcpReceiver.Receive(remoteEndPoint)
                 Catch
                 End Try
                 ' Ignore all RTCP packets obtained
             End While
 
         Catch ex As Exception
-        Finally
         End Try
 
     End Sub
@@ -988,7 +986,6 @@ Partial Friend Class Form1
                     recordingDevice.getPhone.getMedia.StopRecording(Nothing)
                 End If
                 playRecordingButton.Enabled = True
-                recorderOnHook = True
                 recorderOnHook = True
                 recordingDevice.getPhone.SetHookswitchStatus(True, Nothing)
                 recordButton.Text = "Start Recording"
